@@ -35,11 +35,11 @@ Public Class Form1Tests
     End Function
 
     ''' <summary>Runs the timer with a short interval until the list's lines pass the check, or 10 s pass.</summary>
-    Sub Tick(ByVal lines As Func(Of String(), Boolean))
+    Sub Tick(ByVal ready As Func(Of String(), Boolean))
         Form.TextBox2.Text = "500"
         Form.Button1.PerformClick()
         Dim until = Date.Now.AddSeconds(10)
-        While Not lines(Me.Lines()) AndAlso Date.Now < until
+        While Not ready(Lines()) AndAlso Date.Now < until
             Application.DoEvents()
             Thread.Sleep(10)
         End While

@@ -57,8 +57,9 @@ Public Module SqlServer
                         While p < m.Length
                             Dim name = Encoding.Unicode.GetString(m, p + 1, 2 * m(p))
                             p += 2 * m(p) + 10 ' name, status, type, max length, collation
-                            Dim value = Encoding.Unicode.GetString(m, p + 2, BitConverter.ToUInt16(m, p))
-                            p += 2 + BitConverter.ToUInt16(m, p)
+                            Dim length = BitConverter.ToUInt16(m, p)
+                            Dim value = Encoding.Unicode.GetString(m, p + 2, length)
+                            p += 2 + length
                             If sql Is Nothing Then sql = value Else values(name) = value
                         End While
                         Run(w, database, sql, values, &HFF)
