@@ -65,21 +65,24 @@ Public Class Form1
         con.ConnectionString = "Data Source=(local);Initial Catalog=Pay_gamemyth;Persist Security Info=True;Integrated Security=true;"
         cmd.Connection = con
         con.Open()
+        Try
 
 
-        cmd.CommandText = "SELECT * FROM  TblCurrentUser WHERE FirstLoginTime < DATEADD(MINUTE, -1, GETDATE())"
-        rd = cmd.ExecuteReader
+            cmd.CommandText = "SELECT * FROM  TblCurrentUser WHERE FirstLoginTime < DATEADD(MINUTE, -1, GETDATE())"
+            rd = cmd.ExecuteReader
 
 
-        While rd.Read = True
+            While rd.Read = True
 
-            Insert_Point(rd.Item("strClientID").ToString)
+                Insert_Point(rd.Item("strClientID").ToString)
 
-        End While
+            End While
 
-        ' Closing the connection also closes rd. It must be closed before the next tick, because
-        ' ConnectionString can only be set on a closed connection.
-        con.Close()
+        Finally
+            ' Closing the connection also closes rd. It must be closed before the next tick, even
+            ' when this one fails, because ConnectionString can only be set on a closed connection.
+            con.Close()
+        End Try
 
 
     End Sub
@@ -94,19 +97,22 @@ Public Class Form1
         con.ConnectionString = "Data Source=(local);Initial Catalog=youxiuser;Persist Security Info=True;Integrated Security=true;"
         cmd.Connection = con
         con.Open()
+        Try
 
-        cmd.CommandText = "UPDATE usertbl SET Point = Point + @point WHERE account = @account"
-        cmd.Parameters.AddWithValue("@point", TextBox1.Text)
-        cmd.Parameters.AddWithValue("@account", account)
+            cmd.CommandText = "UPDATE usertbl SET Point = Point + @point WHERE account = @account"
+            cmd.Parameters.AddWithValue("@point", TextBox1.Text)
+            cmd.Parameters.AddWithValue("@account", account)
 
 
-        If cmd.ExecuteNonQuery > 0 Then
-            Counter = Counter + 1
-            ' rd still sits on the row Timer1_Tick is handling, so this is the same account.
-            ListBox1.Items.Add(("Insert point success to account : " & rd.Item("strClientID").ToString))
-        End If
+            If cmd.ExecuteNonQuery > 0 Then
+                Counter = Counter + 1
+                ' rd still sits on the row Timer1_Tick is handling, so this is the same account.
+                ListBox1.Items.Add(("Insert point success to account : " & rd.Item("strClientID").ToString))
+            End If
 
-        con.Close()
+        Finally
+            con.Close()
+        End Try
 
     End Sub
 

@@ -79,6 +79,19 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub TickAwardsAgainAfterATickThatFailed()
+        ' Raised straight through OnTick: Mono's timer never ticks again once a tick has thrown.
+        Dim onTick = GetType(Windows.Forms.Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim alice = Point("alice")
+        Form.TextBox1.Text = "abc"
+        Assert.ThrowsAny(Of Exception)(Function() onTick.Invoke(Form.Timer1, {EventArgs.Empty}))
+        Form.TextBox1.Text = "2"
+        onTick.Invoke(Form.Timer1, {EventArgs.Empty})
+        Assert.Equal(alice + 2, Point("alice"))
+        Assert.Equal({"Insert point success to account : alice"}, Lines())
+    End Sub
+
+    <Fact>
     Public Sub TickClearsTheListOnceOverThirtyLinesWereListed()
         For i = 1 To 31
             Form.Button2.PerformClick()
