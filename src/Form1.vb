@@ -26,12 +26,12 @@ Public Class Form1
 
         If Timer1.Enabled = False Then
             Counter = Counter + 1
-            ListBox1.Items.Add(("Timer started !"))
+            ListBox1.Items.Add("Timer started !")
             Timer1.Start()
             Button1.ForeColor = Color.Green
         Else
             Counter = Counter + 1
-            ListBox1.Items.Add(("Timer already started, Please stop first !"))
+            ListBox1.Items.Add("Timer already started, Please stop first !")
         End If
     End Sub
 
@@ -40,10 +40,10 @@ Public Class Form1
             Timer1.Stop()
             Counter = Counter + 1
             Button1.ForeColor = Color.Black
-            ListBox1.Items.Add(("Timer stoped !"))
+            ListBox1.Items.Add("Timer stoped !")
         Else
             Counter = Counter + 1
-            ListBox1.Items.Add(("Timer already stop !"))
+            ListBox1.Items.Add("Timer already stop !")
         End If
     End Sub
 
@@ -107,7 +107,7 @@ Public Class Form1
             If cmd.ExecuteNonQuery > 0 Then
                 Counter = Counter + 1
                 ' rd still sits on the row Timer1_Tick is handling, so this is the same account.
-                ListBox1.Items.Add(("Insert point success to account : " & rd.Item("strClientID").ToString))
+                ListBox1.Items.Add("Insert point success to account : " & rd.Item("strClientID").ToString)
             End If
 
         Finally
